@@ -108,7 +108,7 @@ Public Class Installation
                 OSLanguage = LanguageType.Russian
             End If
 
-            Dim tmp_version As String = CType(Activator.CreateInstance(Type.GetTypeFromProgID("WindowsInstaller.Installer")), WindowsInstaller.Installer).Version
+            Dim tmp_version As String = CType(CreateObject("WindowsInstaller.Installer"), WindowsInstaller.Installer).Version
             Dim tmp_installer As String() = tmp_version.Split(CChar("."))
             Me.WindowsInstallerMajor = CInt(tmp_installer(0))
             Me.WindowsInstallerMinor = CInt(tmp_installer(1))

@@ -98,7 +98,7 @@ Public Class frmLongOperation
         If _workFunction IsNot Nothing Then
             Dim tmp As Common.OperationResult = _workFunction.Invoke
             Select Case tmp.Result
-                Case Common.OperationResult.ResultType.OK
+                Case Common.OperationResult.ResultType.Success
 
                 Case Common.OperationResult.ResultType.Error
                     ' The form is TopMost, so it is sent behind before the message box is shown

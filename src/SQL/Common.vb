@@ -1,5 +1,5 @@
 Imports System.Data.SqlClient
-Imports SetupAllComponents.ExistingInstances
+Imports SetupAllComponents.SQL.ExistingInstances
 
 Namespace SQL
     Friend Class Common
@@ -152,7 +152,7 @@ Namespace SQL
                         ' GO is a client batch separator, not T-SQL, so the script is split on it.
                         ' Only "GO" immediately followed by CRLF separates batches; any other form
                         ' stays inside the batch text.
-                        For Each command In My.Resources.Создание_БД.Split(New String() {"GO" + vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                        For Each command As String In My.Resources.Создание_БД.Split(New String() {"GO" + vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                             cmd.CommandText = command
                             Try
                                 cmd.ExecuteNonQuery()

@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Management
 
+Namespace SQL
 Public Class ExistingInstances
 
     ''' <summary>
@@ -234,3 +235,4 @@ Public Class ExistingInstances
         Return result
     End Function
 End Class
+End Namespace
