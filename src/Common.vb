@@ -245,7 +245,7 @@ Public Class Common
     Public Shared Sub LogEventToFile(ByVal content As String)
 
         content = ChrW(13) & ChrW(10) &
-            String.Format("{1:hh:mm:ss}:" & ChrW(9) & "{0}", content, Now)
+            String.Format("{1:HH:mm:ss}:" & ChrW(9) & "{0}", content, Now)
 
         If String.IsNullOrEmpty(LogFilePath) Then
             LogFilePath = Common.FileMeFullName & ".log.txt"

@@ -533,7 +533,7 @@ Partial Public Class frmMain
     End Sub
     '----------------------------------------------------------------------------------
 
-    Private Sub btnInstruction_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnInstruction_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInstruction.Click
         ' Existence is checked again at click time because the file may have gone since the form
         ' was built.
         If New IO.FileInfo(IO.Path.Combine(FileMePath(), My.Resources.HelpFileName)).Exists Then
