@@ -57,8 +57,8 @@ Namespace SQL
         End Property
 
         ''' <summary>
-        ''' Permission and full-text failures set only ErrorDescription. IsError is set only by
-        ''' connection or query failures, and that is the only flag SetupDatabase checks.
+        ''' Permission, full-text, connection and query failures set IsError with their
+        ''' ErrorDescription; IsError is the flag that frmLongOperation and SetupDatabase check.
         ''' </summary>
         Public Shared Function CheckSQLServer() As Instance
             Dim instance As New Instance
@@ -77,11 +77,13 @@ Namespace SQL
                                 While r.Read()
                                     ' A NULL column counts as passing the check.
                                     If (Not r.IsDBNull(0) AndAlso Not r.GetBoolean(0)) Then
+                                        instance.IsError = True
                                         instance.ErrorDescription = String.Format("У пользователя отсутствуют права на создание базы данных")
                                         Return instance
                                     End If
 
                                     If (Not r.IsDBNull(1) AndAlso Not r.GetBoolean(1)) Then
+                                        instance.IsError = True
                                         instance.ErrorDescription = String.Format("На сервере SQL не установлена служба полнотекстового поиска (Full-text search)")
                                         Return instance
                                     End If
