@@ -91,7 +91,7 @@ Public Class SqlServerTests
 
         Assert.Equal(Common.OperationResult.ResultType.Error, result.Result)
         Assert.StartsWith("Регистрация отклонена", result.Description)
-        Assert.Contains("LicenseValue = <LicenseInfo><RegistrationCode>" & code & "</RegistrationCode></LicenseInfo>", _standIns.SqlServerLog())
+        Assert.Contains(Resources.SQLDatabaseName & ": [OM].[SystemPreferences] LicenseValue = <LicenseInfo><RegistrationCode>" & code & "</RegistrationCode></LicenseInfo>", _standIns.SqlServerLog())
     End Sub
 
     <Fact>

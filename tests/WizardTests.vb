@@ -145,4 +145,30 @@ Public Class WizardTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub NewInstanceIsNamedAboveTheNumbersFound()
+        MyStepsValues.FoundSQLServersTable = New DataTable()
+        MyStepsValues.FoundSQLServersTable.Columns.Add("Экземпляр", GetType(String))
+        Assert.Equal("SyriRex", SQL.Common.ExpressInstanceName())
+
+        MyStepsValues.FoundSQLServersTable.Rows.Add("SyriRex")
+        MyStepsValues.FoundSQLServersTable.Rows.Add("SQLEXPRESS")
+        MyStepsValues.FoundSQLServersTable.Rows.Add("SyriRex2")
+        Assert.Equal("SyriRex3", SQL.Common.ExpressInstanceName())
+    End Sub
+
+    <Fact>
+    Public Sub TrialCodeCarriesTheDateAndTheTrialPeriod()
+        Dim today = Now
+        Dim code = RegistrationCodes.GetTrial(30, today)
+
+        Assert.Matches("^[0-9A-F]{25}$", code)
+        Dim core = Function(part As Integer) Convert.ToInt32(code.Substring(part * 5, 3), 16)
+        Assert.Equal(today.Day, core(0) Mod 100)
+        Assert.Equal(today.Month, core(1) Mod 100)
+        Assert.Equal(today.Year, core(2))
+        Dim seconds = Convert.ToInt64(code.Substring(15, 3) & code.Substring(20, 3), 16)
+        Assert.InRange(seconds, 30 * 86400L - 60, 31 * 86400L)
+    End Sub
+
 End Class

@@ -14,6 +14,7 @@ Friend Class Session
     Private _canCreateDatabase As Boolean
     Private _loginDatabase As String = "master"
     Private _database As String = "master"
+    Private _resetFlagged As Boolean
 
     Public Sub New(server As ServerState, stream As Stream)
         _server = server
@@ -26,8 +27,11 @@ Friend Class Session
                 Dim type As Byte, status As Byte
                 Dim data = ReadMessage(type, status)
                 If data Is Nothing Then Exit Do
-                ' RESETCONNECTION: a pooled connection starts again in its login database.
-                If (status And &H18) <> 0 Then _database = _loginDatabase
+                ' RESETCONNECTION: a pooled connection starts again in its login database. Mono's client
+                ' leaves the flag set on the requests that follow, so only the first of them resets.
+                Dim reset = (status And &H18) <> 0
+                If reset AndAlso Not _resetFlagged Then _database = _loginDatabase
+                _resetFlagged = reset
                 Select Case type
                     Case &H12 : SendPreLogin()
                     Case &H10 : OnLogin(data)
@@ -37,7 +41,9 @@ Friend Class Session
                     Case Else : Send(Done(&HFD, 0, 0, 0))
                 End Select
             Loop
-        Catch ex As IOException
+        Catch ex As Exception
+            ' A request the stand-in can't read ends its connection, not the server.
+            If Not TypeOf ex Is IOException Then Console.Error.WriteLine(ex)
         Finally
             _stream.Close()
         End Try
@@ -194,6 +200,8 @@ Friend Class Session
             Dim name = s.Groups(2).Value
             If s.Groups(1).Value.ToUpperInvariant() = "DROP" Then
                 _server.Databases.Remove(name)
+                ' A session left in the dropped database goes on in master.
+                If Not _server.Databases.ContainsKey(_database) Then _database = "master"
             ElseIf Not _canCreateDatabase Then
                 SendError(262, 14, "CREATE DATABASE permission denied in database 'master'.")
                 Return
