@@ -14,7 +14,6 @@ Friend Class Session
     Private _canCreateDatabase As Boolean
     Private _loginDatabase As String = "master"
     Private _database As String = "master"
-    Private _resetFlagged As Boolean
 
     Public Sub New(server As ServerState, stream As Stream)
         _server = server
@@ -27,11 +26,8 @@ Friend Class Session
                 Dim type As Byte, status As Byte
                 Dim data = ReadMessage(type, status)
                 If data Is Nothing Then Exit Do
-                ' RESETCONNECTION: a pooled connection starts again in its login database. Mono's client
-                ' leaves the flag set on the requests that follow, so only the first of them resets.
-                Dim reset = (status And &H18) <> 0
-                If reset AndAlso Not _resetFlagged Then _database = _loginDatabase
-                _resetFlagged = reset
+                ' RESETCONNECTION: a pooled connection starts again in its login database.
+                If (status And &H18) <> 0 Then _database = _loginDatabase
                 Select Case type
                     Case &H12 : SendPreLogin()
                     Case &H10 : OnLogin(data)
@@ -54,6 +50,7 @@ Friend Class Session
     Private Function ReadMessage(ByRef type As Byte, ByRef status As Byte) As Byte()
         Dim body As New MemoryStream
         Dim header(7) As Byte
+        status = 0
         Do
             If Not ReadExactly(header) Then Return Nothing
             type = header(0)
@@ -200,8 +197,6 @@ Friend Class Session
             Dim name = s.Groups(2).Value
             If s.Groups(1).Value.ToUpperInvariant() = "DROP" Then
                 _server.Databases.Remove(name)
-                ' A session left in the dropped database goes on in master.
-                If Not _server.Databases.ContainsKey(_database) Then _database = "master"
             ElseIf Not _canCreateDatabase Then
                 SendError(262, 14, "CREATE DATABASE permission denied in database 'master'.")
                 Return
