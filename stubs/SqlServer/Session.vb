@@ -10,7 +10,6 @@ Friend Class Session
 
     Private ReadOnly _server As ServerState
     Private ReadOnly _stream As Stream
-    Private _user As String
     Private _canCreateDatabase As Boolean
     Private _loginDatabase As String = "master"
     Private _database As String = "master"
@@ -120,8 +119,7 @@ Friend Class Session
             Dim t As New TokenWriter(&HED)
             t.Write(CUShort(token.Length))
             t.Write(token)
-            _user = Environment.UserName
-            _canCreateDatabase = True
+            _canCreateDatabase = True ' the signed-in Windows user administers the instance
             Send(t.ToArray())
             Return
         End If
@@ -139,7 +137,6 @@ Friend Class Session
             Send(ErrorToken(18456, 14, String.Format("Login failed for user '{0}'.", user)), Done(&HFD, 2, 0, 0))
             Return
         End If
-        _user = user
         _canCreateDatabase = login.Value
         SendLoginReply()
     End Sub
