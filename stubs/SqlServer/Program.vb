@@ -1,5 +1,5 @@
 ' Stand-in for SQL Server and its Browser service, which this machine can't have: a small TDS server
-' on loopback. Usage: mono SqlServerStandIn.exe <instance file>. Each instance of the file listens on
+' on this machine. Usage: mono SqlServerStandIn.exe <instance file>. Each instance of the file listens on
 ' its TCP port; the Browser stand-in on UDP 1434 tells a named instance's port. Databases, procedures
 ' and preferences live in memory while it runs.
 Imports System.Net

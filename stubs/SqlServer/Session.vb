@@ -312,10 +312,10 @@ Friend Class Session
         Dim info As New MemoryStream
         info.WriteByte(type)
         Select Case type
-            Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD ' (n)varchar, (n)char, varbinary, binary
+            Case &HE7, &HA5 ' nvarchar, varbinary: what the wizard's commands send
                 Dim maxLength = r.ReadUInt16()
                 info.Write(BitConverter.GetBytes(maxLength), 0, 2)
-                If type <> &HA5 AndAlso type <> &HAD Then info.Write(r.ReadBytes(5), 0, 5) ' collation
+                If type = &HE7 Then info.Write(r.ReadBytes(5), 0, 5) ' collation
                 If maxLength = &HFFFF Then
                     Dim total = r.ReadUInt64()
                     If total <> UInt64.MaxValue Then
@@ -331,10 +331,6 @@ Friend Class Session
                     Dim length = r.ReadUInt16()
                     If length <> &HFFFF Then p.Value = r.ReadBytes(length)
                 End If
-            Case &H26, &H68, &H6D, &H6E, &H6F ' intn, bitn, floatn, moneyn, datetimen
-                info.WriteByte(r.ReadByte())
-                Dim length = r.ReadByte()
-                If length <> 0 Then p.Value = r.ReadBytes(length)
             Case Else
                 Throw New IOException(String.Format("Parameter type {0:X2} is not supported by the stand-in", type))
         End Select
@@ -343,8 +339,7 @@ Friend Class Session
     End Function
 
     Private Shared Sub WriteValue(t As TokenWriter, p As Parameter)
-        Dim isPlp = p.TypeInfo.Length >= 3 AndAlso p.TypeInfo(1) = &HFF AndAlso p.TypeInfo(2) = &HFF
-        If isPlp Then
+        If p.TypeInfo(1) = &HFF AndAlso p.TypeInfo(2) = &HFF Then ' PLP
             If p.Value Is Nothing Then
                 t.Write(UInt64.MaxValue)
             Else
@@ -352,9 +347,6 @@ Friend Class Session
                 If p.Value.Length > 0 Then t.Write(p.Value.Length) : t.Write(p.Value)
                 t.Write(0)
             End If
-        ElseIf p.TypeInfo.Length = 2 Then
-            t.Write(CByte(If(p.Value Is Nothing, 0, p.Value.Length)))
-            If p.Value IsNot Nothing Then t.Write(p.Value)
         Else
             t.Write(If(p.Value Is Nothing, &HFFFFUS, CUShort(p.Value.Length)))
             If p.Value IsNot Nothing Then t.Write(p.Value)
