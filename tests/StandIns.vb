@@ -13,6 +13,8 @@ Public Class StandIns
     Public ReadOnly State As String = Path.Combine(Path.GetTempPath(), "setup-standins-tests")
 
     Public Sub New()
+        ' Each test run starts from the same empty servers.
+        If File.Exists(Path.Combine(State, "databases.xml")) Then File.Delete(Path.Combine(State, "databases.xml"))
         Run("start")
         Environment.SetEnvironmentVariable("NTLM_USER_FILE", Path.Combine(Root, "stubs", "ntlm-user.txt"))
         Environment.SetEnvironmentVariable("SQLSERVER_STANDIN_INSTANCES", Path.Combine(Root, "stubs", "instances.txt"))

@@ -1,7 +1,7 @@
 ' Stand-in for SQL Server and its Browser service, which this machine can't have: a small TDS server
-' on this machine. Usage: mono SqlServerStandIn.exe <instance file>. Each instance of the file listens on
-' its TCP port; the Browser stand-in on UDP 1434 tells a named instance's port. Databases, procedures
-' and preferences live in memory while it runs.
+' on this machine. Usage: mono SqlServerStandIn.exe <instance file> [database file]. Each instance of the
+' file listens on its TCP port; the Browser stand-in on UDP 1434 tells a named instance's port. Databases,
+' procedures and preferences are kept in the database file (Store.vb), or in memory only without one.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
@@ -11,13 +11,14 @@ Module Program
 
     Sub Main(args As String())
         Dim instances = SqlInstanceInfo.Load(args(0))
+        Dim servers = instances.ConvertAll(Function(info) New ServerState(info))
+        If args.Length > 1 Then Store.Load(args(1), servers)
         ' Loopback, and the addresses that this machine's name resolves to (under Mono its own
         ' interfaces), so that "MACHINE\NAME" reaches the stand-in as well as ".\NAME".
         Dim addresses = {IPAddress.Loopback, IPAddress.IPv6Loopback}.Union(Dns.GetHostAddresses(Environment.MachineName)).ToList()
-        For Each info In instances
-            Dim server As New ServerState(info)
+        For Each server In servers
             For Each address In addresses
-                Listen(address, info.Port, server)
+                Listen(address, server.Info.Port, server)
             Next
         Next
         For Each address In addresses
@@ -77,7 +78,7 @@ Module Program
 
 End Module
 
-''' <summary>What one instance holds while the stand-in runs.</summary>
+''' <summary>What one instance holds.</summary>
 Friend Class ServerState
     Public ReadOnly Info As SqlInstanceInfo
     Public ReadOnly Databases As New Dictionary(Of String, DatabaseState)(StringComparer.OrdinalIgnoreCase)

@@ -212,6 +212,7 @@ Friend Class Session
         End If
         m = Regex.Match(text, "INSERT\s+INTO\s+\[?OM\]?\.\[?SystemPreferences\]?.*?VALUES\s*\(\s*N?'([^']*)'", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         If m.Success AndAlso db.Preferences IsNot Nothing Then db.Preferences(m.Groups(1).Value) = Nothing
+        Store.Save()
         Send(Done(&HFD, 0, 0, 0))
     End Sub
 
@@ -267,6 +268,7 @@ Friend Class Session
                 If prefs.ContainsKey(m.Groups(2).Value) Then
                     prefs(m.Groups(2).Value) = If(value.Value Is Nothing, Nothing, Encoding.Unicode.GetString(value.Value))
                     rows = 1
+                    Store.Save()
                     Console.WriteLine("{0}: [OM].[SystemPreferences] {1} = {2}", _database, m.Groups(2).Value, prefs(m.Groups(2).Value))
                 End If
             End If
