@@ -144,7 +144,7 @@ Public Class Common
 
             Dim procInfo As New ProcessStartInfo
             With procInfo
-                .WorkingDirectory = "%SystemRoot%\system32"
+                .WorkingDirectory = Environment.ExpandEnvironmentVariables("%SystemRoot%\system32")
                 .FileName = "shutdown.exe"
                 .Arguments =
                     String.Format(
@@ -315,7 +315,7 @@ Public Class Common
     Public Shared Sub ExecuteCleanUp()
 
         Dim resourceSet =
-            My.Resources.ResourceManager.GetResourceSet(My.Application.Culture, False, False)
+            My.Resources.ResourceManager.GetResourceSet(My.Application.Culture, True, True)
 
         For Each res As DictionaryEntry In resourceSet
             If CStr(res.Key).ToLower.Contains("insfoldername") Then

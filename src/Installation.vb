@@ -325,7 +325,6 @@ Public Class Installation
                     If Math.Abs(DateDiff(DateInterval.Minute, _downloadLastProgress, Now)) > 2 Then
                         _myWebClient.CancelAsync()
                         System.Windows.Forms.Application.DoEvents()
-                        _downloadInProgress = False
                         result.ErrorDescription = "Превышено время ожидания"
                         Exit While
                     End If
@@ -346,7 +345,7 @@ Public Class Installation
                 End While
 
                 If My.Computer.FileSystem.FileExists(fileName) Then
-                    If My.Computer.FileSystem.GetFileInfo(fileName).Length <> _downloadTotalBytes Then
+                    If _downloadTotalBytes <> -1 AndAlso My.Computer.FileSystem.GetFileInfo(fileName).Length <> _downloadTotalBytes Then
                         result.ErrorDescription = "Размер загруженного файла не совпадает с заданным"
                     End If
                 End If
@@ -431,7 +430,7 @@ Public Class Installation
 
         Dim isLinkMatch As Boolean
 
-        For Each itemDictionary As DictionaryEntry In My.Resources.ResourceManager.GetResourceSet(My.Application.Culture, False, False)
+        For Each itemDictionary As DictionaryEntry In My.Resources.ResourceManager.GetResourceSet(My.Application.Culture, True, True)
 
             If CStr(itemDictionary.Key).ToLower.Contains("link_") Then
 
@@ -570,14 +569,14 @@ Public Class Installation
         End If
 
         If MyStepsValues.IsSetupService Then
-            'Удаление + Копирование + Конфигурация + Запуск
-            StepTotal = StepTotal + 3
+            'Загрузка + Удаление + Копирование + Запуск (+ Конфигурация при установке базы данных)
+            StepTotal = StepTotal + 4
             If MyStepsValues.IsSetupDatabase Then StepTotal += 1
         End If
 
         If MyStepsValues.IsSetupClient Then
-            'Удаление + очистка настроек + Копирование + Конфигурация + Запуск
-            StepTotal = StepTotal + 4
+            'Загрузка + Удаление + очистка настроек + Копирование + Запуск (+ Конфигурация при установке базы данных)
+            StepTotal = StepTotal + 5
             If MyStepsValues.IsSetupDatabase Then StepTotal += 1
         End If
 
@@ -983,6 +982,7 @@ Public Class Installation
             processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
             processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
+            processInstalledUp.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0
@@ -1151,6 +1151,7 @@ Public Class Installation
             processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
             processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
+            processInstalledUp.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
             DownloadSizeTotal = 0
@@ -1195,8 +1196,8 @@ Public Class Installation
                                         "/INSTALLSQLDATADIR=""{0}"" /SQLCOLLATION=""Cyrillic_General_CI_AS"" " + _
                                         "/ADDCURRENTUSERASSQLADMIN=True " + _
                                         "/NPENABLED=1 /TCPENABLED=1 " + _
-                                        "/FTSVCACCOUNT=""NT AUTHORITY\SYSTEM"" /SECURITYMODE=SQL /SAPWD=""<SA_PASSWORD>""", _
-                                str_SQLFilesRoot, str_instance_name)
+                                        "/FTSVCACCOUNT=""NT AUTHORITY\SYSTEM"" /SECURITYMODE=SQL /SAPWD=""{2}""", _
+                                str_SQLFilesRoot, str_instance_name, My.Settings.sqlSAPassword)
 
                 If MyInstallationParameters.OSArchitecture = Parameters.ArchitectureType.x64 Then
 
@@ -1222,6 +1223,7 @@ Public Class Installation
             processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
             processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
+            processInstalledUp.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
             DownloadSizeTotal = 0
@@ -1387,6 +1389,7 @@ Public Class Installation
             End With
             Dim processUninstall As Process = Process.Start(processUninstallStartInfo)
             processUninstall.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
+            processUninstall.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0
@@ -1455,6 +1458,7 @@ Public Class Installation
             processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
             processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
+            processInstalledUp.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0

@@ -130,8 +130,8 @@ Public Class MyStepsValues
     Public Shared Sub MoveNext()
 
         ' The SQL setters ignore writes unless CurrentStep is 3. This normalisation must run
-        ' before the step number changes below.
-        If CurrentStep = 3 Then
+        ' before the step number changes below, and only when the database component is chosen.
+        If CurrentStep = 3 And IsSetupDatabase Then
             If IsSQLSetupNew Then
                 SQLName = ".\" & SQL.Common.ExpressInstanceName()
             Else
@@ -149,6 +149,7 @@ Public Class MyStepsValues
                 End If
                 Dim frmLongOperation As New frmLongOperation("Проверка подключения к SQL...", AddressOf SQL.Common.CheckSQLServer, False)
                 frmLongOperation.ShowDialog()
+                frmLongOperation.Dispose()
                 Dim sqlInstance As SQL.ExistingInstances.Instance = frmLongOperation.SQLInstance
                 ' A failed connection check leaves the wizard on step 3.
                 If frmLongOperation.DialogResultCustom <> MsgBoxResult.Ok Then Exit Sub
@@ -161,7 +162,7 @@ Public Class MyStepsValues
 
             ' Registration writes to the database, so step 6 is skipped when no database is chosen
             ' or installed.
-            If Not IsSetupDatabase And Not _IsInstalledDatabase Then
+            If Not IsSetupDatabase Or Not _IsInstalledDatabase Then
                 CurrentStep = 7
             Else
                 CurrentStep = 6
@@ -172,6 +173,7 @@ Public Class MyStepsValues
             RegistrationIsCompleted = False
             Dim frmLongOperation As New frmLongOperation("Выполняется регистрация программы...", AddressOf RegistrationCodes.WriteToDatabase, False)
             frmLongOperation.ShowDialog()
+            frmLongOperation.Dispose()
             ' A failed registration stays on step 6 with RegistrationIsCompleted False, so it can
             ' be retried.
             If frmLongOperation.DialogResultCustom <> MsgBoxResult.Ok Then Exit Sub
@@ -328,7 +330,9 @@ Public Class MyStepsValues
     Public Shared Function RefreshDriveList() As Common.OperationResult
         Dim result As New Common.OperationResult
         Try
-            FoundFixedDrivesTable.Rows.Clear()
+            ' A new table is filled, as this runs on the step's worker thread while the drive list
+            ' is still bound to the old one; step 3 binds the new table when the work is done.
+            FoundFixedDrivesTable = FoundFixedDrivesTable.Clone()
 
             For Each fsDrive As System.IO.DriveInfo In My.Computer.FileSystem.Drives
                 If fsDrive.DriveType = IO.DriveType.Fixed Then
@@ -389,7 +393,7 @@ Public Class MyStepsValues
             IsSQLSetupExistingNet = .isSQLSetupExistingNet
             _SQLName = .sqlName
             _SQLUser = .sqlUser
-            _SQLPassword = .sqlPassword
+            _SQLPassword = If(String.IsNullOrWhiteSpace(.sqlPassword), String.Empty, Text.Encoding.UTF8.GetString(Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(.sqlPassword), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser)))
             _SQLUseTrustedConnection = .sqlUseTrustedConnection
             _SQLTrustedConnectionOnly = .sqlTrustedConnectionOnly
             FixedDriveName = .FixedDriveName
@@ -418,7 +422,8 @@ Public Class MyStepsValues
             .isSQLSetupExistingNet = IsSQLSetupExistingNet
             .sqlName = _SQLName
             .sqlUser = _SQLUser
-            .sqlPassword = _SQLPassword
+            ' The password is saved encrypted for this Windows user, never as plain text.
+            .sqlPassword = If(String.IsNullOrEmpty(_SQLPassword), String.Empty, Convert.ToBase64String(Security.Cryptography.ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(_SQLPassword), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser)))
             .sqlUseTrustedConnection = _SQLUseTrustedConnection
             .sqlTrustedConnectionOnly = _SQLTrustedConnectionOnly
             .FixedDriveName = FixedDriveName

@@ -70,7 +70,7 @@ Partial Public Class frmMain
         eptxtS6FullName = New ErrorProvider
         With eptxtS6FullName
             .SetIconAlignment(txtS6FullName, ErrorIconAlignment.MiddleLeft)
-            .SetIconPadding(dgvS3FoundSqlServers, -30)
+            .SetIconPadding(txtS6FullName, -30)
             .BlinkRate = 500
             .BlinkStyle = ErrorBlinkStyle.AlwaysBlink
         End With
@@ -78,7 +78,7 @@ Partial Public Class frmMain
         eptxtS6FullCode = New ErrorProvider
         With eptxtS6FullCode
             .SetIconAlignment(txtS6FullCode, ErrorIconAlignment.MiddleLeft)
-            .SetIconPadding(dgvS3FoundSqlServers, -30)
+            .SetIconPadding(txtS6FullCode, -30)
             .BlinkRate = 500
             .BlinkStyle = ErrorBlinkStyle.AlwaysBlink
         End With
@@ -232,6 +232,7 @@ Partial Public Class frmMain
             ' from the table that the step initializer already filled.
             Dim frm As New frmLongOperation("Выполняется опрос экземпляров SQL...", New frmLongOperation.WorkFunction(AddressOf MyStepsValues.RefreshFoundSQLServersList), False)
             frm.ShowDialog()
+            frm.Dispose()
             frm = Nothing
         End If
         '-----------------------------------------------------
@@ -595,6 +596,7 @@ Partial Public Class frmMain
             ' ShowDialog blocks here until the wait form closes. The flag below is set only
             ' afterwards, so later visits to step 3 skip the modal poll.
             longFrm.ShowDialog()
+            longFrm.Dispose()
 
             ' укщзываем, что список уже обновлялся, после первого опроса SQL серверов для уже выполненного шага
             MyStepsValues.IsSQLListWasRefreshed = True

@@ -30,8 +30,14 @@ Public Class InstallTests
     <Fact>
     Public Sub InstallDownloadsAndRunsAMissingPrerequisite()
         ChooseNewInstanceMissingDotNet()
-
-        Assert.Equal(0, AnsweringMessageBoxes(Sub() Installation.Install()))
+        ' Regional settings other than the interface language, as on many Windows machines.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+        Try
+            Assert.Equal(0, AnsweringMessageBoxes(Sub() Installation.Install()))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Assert.Contains("Завершена загрузка файла ""dotnetfx35setup.exe""", Installation.JournalContent)
         Assert.Contains("Завершена установка дистрибутива ""dotnetfx35setup.exe"", код выхода программы = 0", Installation.JournalContent)

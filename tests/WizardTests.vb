@@ -36,6 +36,22 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub SavedProgressKeepsTheSqlPasswordOutOfPlainText()
+        MyStepsValues.CurrentStep = 3
+        MyStepsValues.SQLPassword = "Setup2008"
+        Try
+            MyStepsValues.SaveSettings()
+            Assert.DoesNotContain("Setup2008", Settings.sqlPassword)
+
+            MyStepsValues.SQLPassword = ""
+            MyStepsValues.LoadSettings()
+            Assert.Equal("Setup2008", MyStepsValues.SQLPassword)
+        Finally
+            Settings.Reset()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Step1AllowsNextOnlyOnceTheAgreementIsAccepted()
         Using form = ShowWizard(1)
             Assert.Contains("ЛИЦЕНЗИОННОЕ СОГЛАШЕНИЕ", form.rtbS1LicenseText.Text)
@@ -70,7 +86,9 @@ Public Class WizardTests
         Using form = ShowWizard(3)
             MyStepsValues.FixedDriveName = "D:\"
             form.cbS2SetupService.Checked = False
-            form.btnNextStep.PerformClick()
+            ' Chosen before the database component was deselected on step 2: no instance is checked.
+            form.rbS3ExistingSQLLocal.Checked = True
+            Assert.Equal(0, AnsweringMessageBoxes(Sub() form.btnNextStep.PerformClick()))
             Assert.True(PumpUntil(Function() MyStepsValues.CurrentStep = 4 AndAlso form.btnNextStep.Enabled))
 
             Dim summary = form.tbS4SetupSummary.Text
@@ -100,6 +118,17 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub RegistrationIsSkippedWhenTheDatabaseWasNotInstalled()
+        MyStepsValues.IsSetupDatabase = True
+        MyStepsValues.IsInstalledDatabase = False
+        MyStepsValues.CurrentStep = 5
+
+        MyStepsValues.MoveNext()
+
+        Assert.Equal(7, MyStepsValues.CurrentStep)
+    End Sub
+
+    <Fact>
     Public Sub ExitAsksTwiceAndClosesTheWizard()
         Using form = ShowWizard(2)
             Assert.Equal(1, AnsweringMessageBoxes(Sub() form.btnExit.PerformClick(), DialogResult.No))
@@ -119,8 +148,15 @@ Public Class WizardTests
         File.WriteAllText(help, "")
         Common.LogEventToFile("cleanup test")
 
-        ' The clean-up script is started last; Linux has no cmd.exe for it (README).
-        Record.Exception(Sub() Common.ExecuteCleanUp())
+        ' The clean-up script is started last; Linux has no cmd.exe for it (README). Regional
+        ' settings other than the interface language, as on many Windows machines.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+        Try
+            Record.Exception(Sub() Common.ExecuteCleanUp())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Assert.False(Directory.Exists(downloads))
         Assert.False(File.Exists(help))

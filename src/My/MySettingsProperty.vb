@@ -233,6 +233,13 @@ Namespace My
                 Me("sqlTrustedConnectionOnly") = value
             End Set
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("<SA_PASSWORD>")> _
+        Public ReadOnly Property sqlSAPassword() As String
+            Get
+                Return CType(Me("sqlSAPassword"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
