@@ -30,14 +30,8 @@ Public Class InstallTests
     <Fact>
     Public Sub InstallDownloadsAndRunsAMissingPrerequisite()
         ChooseNewInstanceMissingDotNet()
-        ' Regional settings other than the interface language, as on many Windows machines.
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
-        Try
-            Assert.Equal(0, AnsweringMessageBoxes(Sub() Installation.Install()))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+
+        WithRussianRegionalSettings(Sub() Assert.Equal(0, AnsweringMessageBoxes(Sub() Installation.Install())))
 
         Assert.Contains("Завершена загрузка файла ""dotnetfx35setup.exe""", Installation.JournalContent)
         Assert.Contains("Завершена установка дистрибутива ""dotnetfx35setup.exe"", код выхода программы = 0", Installation.JournalContent)

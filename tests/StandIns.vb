@@ -67,6 +67,17 @@ Public Module UI
         Return condition()
     End Function
 
+    ''' <summary>Runs the work with Russian regional settings, other than the interface language, as on many Windows machines.</summary>
+    Public Sub WithRussianRegionalSettings(work As Action)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
+        Try
+            work()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Answers the message boxes that this thread shows while the work runs, in turn with the given
     ''' results, and returns how many were answered. A message box runs its own message loop on the

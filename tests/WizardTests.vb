@@ -148,15 +148,8 @@ Public Class WizardTests
         File.WriteAllText(help, "")
         Common.LogEventToFile("cleanup test")
 
-        ' The clean-up script is started last; Linux has no cmd.exe for it (README). Regional
-        ' settings other than the interface language, as on many Windows machines.
-        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ru-RU")
-        Try
-            Record.Exception(Sub() Common.ExecuteCleanUp())
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = culture
-        End Try
+        ' The clean-up script is started last; Linux has no cmd.exe for it (README).
+        WithRussianRegionalSettings(Sub() Record.Exception(Sub() Common.ExecuteCleanUp()))
 
         Assert.False(Directory.Exists(downloads))
         Assert.False(File.Exists(help))
