@@ -392,7 +392,7 @@ Public Class Installation
 
     End Sub
 
-    Private Shared Sub myWebClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles _myWebClient.DownloadProgressChanged
+    Private Shared Sub _myWebClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles _myWebClient.DownloadProgressChanged
 
         Static lastProgressPercentage As Integer
 
@@ -416,7 +416,7 @@ Public Class Installation
 
 #Region "Определение наименования файла загрузки в целевой папке"
 
-    Private Shared Function _GetDowloadsLinks(ByVal filterWordsCSV As String, ByVal ignoreArchitecture As Boolean, ByVal ignoreLanguage As Boolean, ByVal ignoreOSFamily As Boolean) As List(Of String)
+    Private Shared Function _GetDownloadLinks(ByVal filterWordsCSV As String, ByVal ignoreArchitecture As Boolean, ByVal ignoreLanguage As Boolean, ByVal ignoreOSFamily As Boolean) As List(Of String)
 
         Dim result As New List(Of String)
         Dim filterWordsSplit As String() = New String() {}
@@ -489,11 +489,11 @@ Public Class Installation
 
     End Function
 
-    Private Shared Function _GetFileNameFromDowloadLinks(ByVal filterWordsCSV As String) As String
+    Private Shared Function _GetFileNameFromDownloadLinks(ByVal filterWordsCSV As String) As String
 
         Dim result As String = String.Empty
 
-        For Each link As String In _GetDowloadsLinks(filterWordsCSV, False, False, False)
+        For Each link As String In _GetDownloadLinks(filterWordsCSV, False, False, False)
 
             If Not String.IsNullOrEmpty(link) Then
 
@@ -513,10 +513,10 @@ Public Class Installation
 
     End Function
 
-    Private Shared Function _GetFileNamesFromDowloadLinks(ByVal filterWordsCSV As String) As String()
+    Private Shared Function _GetFileNamesFromDownloadLinks(ByVal filterWordsCSV As String) As String()
 
         Dim result As New List(Of String)
-        Dim downloadLinks As List(Of String) = _GetDowloadsLinks(filterWordsCSV, True, True, True)
+        Dim downloadLinks As List(Of String) = _GetDownloadLinks(filterWordsCSV, True, True, True)
 
         For Each link As String In downloadLinks
 
@@ -875,7 +875,7 @@ Public Class Installation
 
             'Для .NET Framework используем полную сборку, если она уже есть в папке, иначе только загрузчик
             If componentName = "DNF" Then
-                tmp_str = _GetFileNameFromDowloadLinks("DNF,Full")
+                tmp_str = _GetFileNameFromDownloadLinks("DNF,Full")
                 fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
                 If fileDemand.Exists Then
                     componentName = "DNF,Full"
@@ -885,7 +885,7 @@ Public Class Installation
                 fileDemand = Nothing
             End If
 
-            tmp_str = _GetFileNameFromDowloadLinks(componentName)
+            tmp_str = _GetFileNameFromDownloadLinks(componentName)
 
             fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
 
@@ -904,7 +904,7 @@ Public Class Installation
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDowloadsLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
                         isDownloadDescription = result_downloading.Description
 
@@ -1050,7 +1050,7 @@ Public Class Installation
             str_componentFolderName = dir_installer.FullName
             dir_installer = Nothing
 
-            For Each link As String In _GetFileNamesFromDowloadLinks("SSE")
+            For Each link As String In _GetFileNamesFromDownloadLinks("SSE")
                 Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, link))
                 If fileDemand.Exists Then
                     If fileDemand.Length > 0 Then
@@ -1065,7 +1065,7 @@ Public Class Installation
 
             If String.IsNullOrEmpty(tmp_str) Then
 
-                tmp_str = _GetFileNameFromDowloadLinks("SSE")
+                tmp_str = _GetFileNameFromDownloadLinks("SSE")
 
                 Dim isDownloadSuccess As Boolean = False
                 Dim isDownloadDescription As String = String.Empty
@@ -1078,7 +1078,7 @@ Public Class Installation
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDowloadsLinks("SSE", False, False, False).ToArray, IO.Path.Combine(str_componentFolderName, tmp_str))
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks("SSE", False, False, False).ToArray, IO.Path.Combine(str_componentFolderName, tmp_str))
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
                         isDownloadDescription = result_downloading.Description
 
@@ -1299,7 +1299,7 @@ Public Class Installation
             str_componentFolderName = dir_installer.FullName
             dir_installer = Nothing
 
-            Dim tmp_str As String = _GetFileNameFromDowloadLinks(componentName)
+            Dim tmp_str As String = _GetFileNameFromDownloadLinks(componentName)
             Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
             If Not (fileDemand.Exists AndAlso (Not fileDemand.Exists OrElse fileDemand.Length <> 0)) Then
 
@@ -1316,7 +1316,7 @@ Public Class Installation
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDowloadsLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
                         isDownloadDescription = result_downloading.Description
 

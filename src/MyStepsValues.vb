@@ -154,7 +154,7 @@ Public Class MyStepsValues
                 ' A failed connection check leaves the wizard on step 3.
                 If frmLongOperation.DialogResultCustom <> MsgBoxResult.Ok Then Exit Sub
                 frmLongOperation = Nothing
-                SQLTrustedConnectionOnly = Not sqlInstance.SQLAuthorizatonEnabled
+                SQLTrustedConnectionOnly = Not sqlInstance.SQLAuthorizationEnabled
             End If
         End If
 

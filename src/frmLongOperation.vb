@@ -14,7 +14,7 @@ Public Class frmLongOperation
     Private _operationStartDelayed As Boolean
     Private _threadStarted As Boolean
     Public Property DialogResultCustom As MsgBoxResult
-    Private _isComplteted As Boolean = False
+    Private _isCompleted As Boolean = False
 
 
 #End Region
@@ -83,14 +83,14 @@ Public Class frmLongOperation
 
         ' The form is closed here on the UI thread, never from the worker. The worker only sets
         ' this flag.
-        If _isComplteted Then
+        If _isCompleted Then
             tmrSign.Stop()
             Me.Close()
         End If
     End Sub
 
     Private Sub _threadFunction()
-        _isComplteted = False
+        _isCompleted = False
         ' The caller reads this after the form closes: OK on success, Cancel after an error, and
         ' the user's choice after a warning.
         DialogResultCustom = MsgBoxResult.Ok
@@ -142,7 +142,7 @@ Public Class frmLongOperation
             End If
         End If
 
-        _isComplteted = True
+        _isCompleted = True
     End Sub
 
     Public Delegate Sub MeSendToBack()

@@ -29,7 +29,7 @@ Public Class SqlServerTests
         Assert.False(found(1).IsError, found(1).ErrorDescription)
         Assert.True(found(2).IsError)
         Assert.Contains("Full-text", found(2).ErrorDescription)
-        Assert.False(found(2).SQLAuthorizatonEnabled)
+        Assert.False(found(2).SQLAuthorizationEnabled)
 
         Assert.True(SQL.ExistingInstances.IsExists(".\SQLEXPRESS"))
         Assert.True(SQL.ExistingInstances.IsExists(My.Computer.Name & "\sqlexpress"))
@@ -41,7 +41,7 @@ Public Class SqlServerTests
         Choose("127.0.0.1", "setup", "Setup2008")
         Dim passed = SQL.Common.CheckSQLServer()
         Assert.False(passed.IsError, passed.ErrorDescription)
-        Assert.True(passed.SQLAuthorizatonEnabled)
+        Assert.True(passed.SQLAuthorizationEnabled)
 
         Choose("127.0.0.1", "setup", "wrong")
         Dim refused = SQL.Common.CheckSQLServer()

@@ -89,7 +89,7 @@ Namespace SQL
                                     End If
 
                                     If (Not r.IsDBNull(2)) Then
-                                        instance.SQLAuthorizatonEnabled = r.GetBoolean(2)
+                                        instance.SQLAuthorizationEnabled = r.GetBoolean(2)
                                     End If
                                 End While
                             End Using

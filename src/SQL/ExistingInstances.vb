@@ -12,7 +12,7 @@ Public Class ExistingInstances
         Public Name As String
         Public Version As String
         Public Edition As String
-        Public SQLAuthorizatonEnabled As Boolean
+        Public SQLAuthorizationEnabled As Boolean
         Public IsError As Boolean
         Public IsWarning As Boolean
         Public ErrorDescription As String
@@ -104,7 +104,7 @@ Public Class ExistingInstances
                                             End If
 
                                             If (Not r.IsDBNull(2)) Then
-                                                i.SQLAuthorizatonEnabled = r.GetBoolean(2)
+                                                i.SQLAuthorizationEnabled = r.GetBoolean(2)
                                             End If
                                         End While
                                     End Using
