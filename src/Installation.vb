@@ -64,7 +64,7 @@ Public Class Installation
             IsInstalledFramework35 = False
             IsInstalledPowerShell = False
 
-            Dim obj_temp As Object
+            Dim registryValue As Object
 
             Select Case CInt(My.Computer.Info.OSVersion.Split(CChar("."))(0))
                 Case 5
@@ -93,9 +93,9 @@ Public Class Installation
             Try
                 Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", False)
 
-                    Dim str_temp As String = CStr(regKeyTmp.GetValue("PROCESSOR_ARCHITECTURE"))
-                    If str_temp.ToLowerInvariant = "amd64" Then OSArchitecture = ArchitectureType.x64
-                    If str_temp.ToLowerInvariant = "x86" Then OSArchitecture = ArchitectureType.x32
+                    Dim processorArchitecture As String = CStr(regKeyTmp.GetValue("PROCESSOR_ARCHITECTURE"))
+                    If processorArchitecture.ToLowerInvariant = "amd64" Then OSArchitecture = ArchitectureType.x64
+                    If processorArchitecture.ToLowerInvariant = "x86" Then OSArchitecture = ArchitectureType.x32
 
                 End Using
             Catch ex As Exception
@@ -108,23 +108,22 @@ Public Class Installation
                 OSLanguage = LanguageType.Russian
             End If
 
-            Dim tmp_version As String = CType(CreateObject("WindowsInstaller.Installer"), WindowsInstaller.Installer).Version
-            Dim tmp_installer As String() = tmp_version.Split(CChar("."))
-            Me.WindowsInstallerMajor = CInt(tmp_installer(0))
-            Me.WindowsInstallerMinor = CInt(tmp_installer(1))
-            tmp_installer = Nothing
+            Dim installerVersionParts As String() = CType(CreateObject("WindowsInstaller.Installer"), WindowsInstaller.Installer).Version.Split(CChar("."))
+            Me.WindowsInstallerMajor = CInt(installerVersionParts(0))
+            Me.WindowsInstallerMinor = CInt(installerVersionParts(1))
+            installerVersionParts = Nothing
 
             Try
                 Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v3.5", False)
 
                     If regKeyTmp IsNot Nothing Then
-                        obj_temp = regKeyTmp.GetValue("Install")
-                        If obj_temp IsNot Nothing Then
-                            Me.IsInstalledFramework35 = (CInt(obj_temp) = 1)
+                        registryValue = regKeyTmp.GetValue("Install")
+                        If registryValue IsNot Nothing Then
+                            Me.IsInstalledFramework35 = (CInt(registryValue) = 1)
                             If Me.IsInstalledFramework35 Then
-                                obj_temp = regKeyTmp.GetValue("SP")
-                                If obj_temp IsNot Nothing Then
-                                    Me.IsInstalledFramework35 = (CInt(obj_temp) = 1)
+                                registryValue = regKeyTmp.GetValue("SP")
+                                If registryValue IsNot Nothing Then
+                                    Me.IsInstalledFramework35 = (CInt(registryValue) = 1)
                                 End If
                             End If
                         End If
@@ -139,9 +138,9 @@ Public Class Installation
                 Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\PowerShell\1", False)
 
                     If regKeyTmp IsNot Nothing Then
-                        obj_temp = regKeyTmp.GetValue("Install")
-                        If obj_temp IsNot Nothing Then
-                            Me.IsInstalledPowerShell = (CInt(obj_temp) = 1)
+                        registryValue = regKeyTmp.GetValue("Install")
+                        If registryValue IsNot Nothing Then
+                            Me.IsInstalledPowerShell = (CInt(registryValue) = 1)
                         End If
                     End If
 
@@ -425,8 +424,7 @@ Public Class Installation
             filterWordsSplit = filterWordsCSV.Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
         End If
 
-        Dim tmp_str As String
-        Dim tmp_values As String()
+        Dim linkValues As String()
 
         Dim isLinkMatch As Boolean
 
@@ -469,13 +467,12 @@ Public Class Installation
 
                 If isLinkMatch Then
 
-                    tmp_str = CStr(itemDictionary.Value)
-                    tmp_values = tmp_str.Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
+                    linkValues = CStr(itemDictionary.Value).Split(New String() {";"}, StringSplitOptions.RemoveEmptyEntries)
 
-                    For Each tmp_value As String In tmp_values
-                        tmp_value = tmp_value.Trim
-                        If Not String.IsNullOrEmpty(tmp_value) AndAlso Not result.Contains(tmp_value) Then
-                            result.Add(tmp_value)
+                    For Each linkValue As String In linkValues
+                        linkValue = linkValue.Trim
+                        If Not String.IsNullOrEmpty(linkValue) AndAlso Not result.Contains(linkValue) Then
+                            result.Add(linkValue)
                         End If
                     Next
 
@@ -580,7 +577,7 @@ Public Class Installation
             If MyStepsValues.IsSetupDatabase Then StepTotal += 1
         End If
 
-        Dim Result_TrackBreaks As Boolean = False
+        Dim hasErrors As Boolean = False
 
         StepCurrent += 1
         StepCurrentDescription = "Определение порядка установки компонентов"
@@ -610,7 +607,7 @@ Public Class Installation
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
                         _AddJournalLine("Установка компонента завершена с ошибкой: " + result_internal.Description)
-                        Result_TrackBreaks = True
+                        hasErrors = True
                     End If
 
                     If result_internal.IsRestartRequired Then
@@ -633,7 +630,7 @@ Public Class Installation
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
                         _AddJournalLine("Установка компонента завершена с ошибкой: " + result_internal.Description)
-                        Result_TrackBreaks = True
+                        hasErrors = True
                     End If
 
                     If result_internal.IsRestartRequired Then
@@ -656,7 +653,7 @@ Public Class Installation
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
                         _AddJournalLine("Установка компонента завершена с ошибкой: " + result_internal.Description)
-                        Result_TrackBreaks = True
+                        hasErrors = True
                     End If
 
                     If result_internal.IsRestartRequired Then
@@ -679,7 +676,7 @@ Public Class Installation
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
                         _AddJournalLine("Установка компонента завершена с ошибкой: " + result_internal.Description)
-                        Result_TrackBreaks = True
+                        hasErrors = True
                     End If
 
                     If result_internal.IsRestartRequired Then
@@ -712,7 +709,7 @@ Public Class Installation
                     DownloadSizeCurrent = 0
                     DownloadDescription = String.Empty
                     _AddJournalLine(vbTab + "Завершено с ошибкой: " + result_internal.Description)
-                    Result_TrackBreaks = True
+                    hasErrors = True
                 Else
                     MyStepsValues.IsInstalledDatabase = True
                     If result_internal.Result = OperationResult.ResultType.Warning Then
@@ -747,7 +744,7 @@ Public Class Installation
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
                 _AddJournalLine(vbTab + "Завершено с ошибкой: " + result_internal.Description)
-                Result_TrackBreaks = True
+                hasErrors = True
 
             Else
                 MyStepsValues.IsInstalledClient = True
@@ -773,7 +770,7 @@ Public Class Installation
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
                 _AddJournalLine(vbTab + "Завершено с ошибкой: " + result_internal.Description)
-                Result_TrackBreaks = True
+                hasErrors = True
             Else
                 MyStepsValues.IsInstalledService = True
                 StepCurrentDescription = "Готово"
@@ -793,7 +790,7 @@ Public Class Installation
         DownloadDescription = String.Empty
         _AddJournalLine("Установка завершена")
 
-        If Result_TrackBreaks Then
+        If hasErrors Then
             MsgBox("В процессе установки компонентов возникали ошибки, содержимое журнала установки сохранено в файле """ + Common.FileMeFullName + ".log.txt"" в папке запуска программы." + vbCrLf + _
                    "Возможно, часть ошибок удастся исправить обновлением операционной системы с помощью ""Центра обновления Windows""", MsgBoxStyle.Exclamation, "Предупреждение")
         End If
@@ -832,7 +829,7 @@ Public Class Installation
             Dim processInstalledUp As Process
             Dim processInstalledUpStartInfo As ProcessStartInfo
             Dim processInstalledExitCodeText As String
-            Dim tmp_str As String
+            Dim str_distributionFileName As String
 
             Dim str_componentName As String
             Dim str_componentFolderName As String
@@ -875,8 +872,8 @@ Public Class Installation
 
             'Для .NET Framework используем полную сборку, если она уже есть в папке, иначе только загрузчик
             If componentName = "DNF" Then
-                tmp_str = _GetFileNameFromDownloadLinks("DNF,Full")
-                fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
+                str_distributionFileName = _GetFileNameFromDownloadLinks("DNF,Full")
+                fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
                 If fileDemand.Exists Then
                     componentName = "DNF,Full"
                 Else
@@ -885,36 +882,36 @@ Public Class Installation
                 fileDemand = Nothing
             End If
 
-            tmp_str = _GetFileNameFromDownloadLinks(componentName)
+            str_distributionFileName = _GetFileNameFromDownloadLinks(componentName)
 
-            fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
+            fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
 
             If Not (fileDemand.Exists AndAlso (Not fileDemand.Exists OrElse fileDemand.Length <> 0)) Then
 
                 If fileDemand.Exists Then fileDemand.Delete()
 
                 Dim isDownloadSuccess As Boolean = False
-                Dim isDownloadDescription As String = String.Empty
+                Dim downloadErrorDescription As String = String.Empty
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", str_componentName)
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", str_distributionFileName))
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
                     Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
-                        isDownloadDescription = result_downloading.Description
+                        downloadErrorDescription = result_downloading.Description
 
                         StepCurrentDescription = "Ошибка"
                         DownloadSizeTotal = 0
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
 
-                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, tmp_str))
-                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", tmp_str, isDownloadDescription))
+                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, str_distributionFileName))
+                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                     Else
                         isDownloadSuccess = True
                         Exit For
@@ -924,14 +921,14 @@ Public Class Installation
                 Next
 
                 If Not isDownloadSuccess Then
-                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", tmp_str, isDownloadDescription))
+                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                 End If
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", str_componentName)
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", str_distributionFileName))
 
             Else
 
@@ -939,7 +936,7 @@ Public Class Installation
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Найден существующий файл дистрибутива ""{0}"", он будет использован для установки", tmp_str))
+                _AddJournalLine(String.Format("Найден существующий файл дистрибутива ""{0}"", он будет использован для установки", str_distributionFileName))
 
             End If
 
@@ -958,20 +955,20 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", tmp_str))
+            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
             processInstalledUpStartInfo = New ProcessStartInfo
             With processInstalledUpStartInfo
                 .CreateNoWindow = False
                 .UseShellExecute = False
 
-                If tmp_str.EndsWith(".msu") Then
+                If str_distributionFileName.EndsWith(".msu") Then
                     .WorkingDirectory = Environment.GetFolderPath(Environment.SpecialFolder.System)
                     .FileName = "wusa.exe"
-                    .Arguments = String.Format("""{0}"" /quiet /norestart", IO.Path.Combine(str_componentFolderName, tmp_str))
+                    .Arguments = String.Format("""{0}"" /quiet /norestart", IO.Path.Combine(str_componentFolderName, str_distributionFileName))
                 Else
                     .WorkingDirectory = str_componentFolderName
-                    .FileName = IO.Path.Combine(str_componentFolderName, tmp_str)
+                    .FileName = IO.Path.Combine(str_componentFolderName, str_distributionFileName)
                     .Arguments = "/passive /norestart"
                 End If
 
@@ -988,7 +985,7 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", tmp_str, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
@@ -1027,7 +1024,7 @@ Public Class Installation
 
         Try
 
-            Dim tmp_str As String = String.Empty
+            Dim str_distributionFileName As String = String.Empty
             Dim str_componentFolderName As String = INSFolderNameSSE
 
             StepCurrent += 1
@@ -1054,7 +1051,7 @@ Public Class Installation
                 Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, link))
                 If fileDemand.Exists Then
                     If fileDemand.Length > 0 Then
-                        tmp_str = fileDemand.Name
+                        str_distributionFileName = fileDemand.Name
                     Else
                         fileDemand.Delete()
                     End If
@@ -1063,32 +1060,32 @@ Public Class Installation
                 fileDemand = Nothing
             Next
 
-            If String.IsNullOrEmpty(tmp_str) Then
+            If String.IsNullOrEmpty(str_distributionFileName) Then
 
-                tmp_str = _GetFileNameFromDownloadLinks("SSE")
+                str_distributionFileName = _GetFileNameFromDownloadLinks("SSE")
 
                 Dim isDownloadSuccess As Boolean = False
-                Dim isDownloadDescription As String = String.Empty
+                Dim downloadErrorDescription As String = String.Empty
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", "Microsoft SQL Server Express 2008 R2")
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", str_distributionFileName))
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks("SSE", False, False, False).ToArray, IO.Path.Combine(str_componentFolderName, tmp_str))
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks("SSE", False, False, False).ToArray, IO.Path.Combine(str_componentFolderName, str_distributionFileName))
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
-                        isDownloadDescription = result_downloading.Description
+                        downloadErrorDescription = result_downloading.Description
 
                         StepCurrentDescription = "Ошибка"
                         DownloadSizeTotal = 0
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
 
-                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, tmp_str))
-                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", tmp_str, isDownloadDescription))
+                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, str_distributionFileName))
+                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                     Else
                         isDownloadSuccess = True
                         Exit For
@@ -1098,14 +1095,14 @@ Public Class Installation
                 Next
 
                 If Not isDownloadSuccess Then
-                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", tmp_str, isDownloadDescription))
+                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                 End If
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", "Microsoft SQL Server Express 2008 R2")
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", str_distributionFileName))
 
             Else
 
@@ -1113,7 +1110,7 @@ Public Class Installation
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Найден существующий файл ""{0}"", он будет использован для установки", tmp_str))
+                _AddJournalLine(String.Format("Найден существующий файл ""{0}"", он будет использован для установки", str_distributionFileName))
 
             End If
 
@@ -1130,7 +1127,7 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Начата распаковка файла дистрибутива ""{0}"" в папку ""{1}""", tmp_str, str_componentFolderName))
+            _AddJournalLine(String.Format("Начата распаковка файла дистрибутива ""{0}"" в папку ""{1}""", str_distributionFileName, str_componentFolderName))
 
             Dim processInstalledUp As Process
             Dim processInstalledUpStartInfo As ProcessStartInfo
@@ -1142,7 +1139,7 @@ Public Class Installation
                 .CreateNoWindow = False
                 .UseShellExecute = False
                 .WorkingDirectory = str_componentFolderName
-                .FileName = IO.Path.Combine(str_componentFolderName, tmp_str)
+                .FileName = IO.Path.Combine(str_componentFolderName, str_distributionFileName)
                 .Arguments = String.Format("/X: ""{0}"" /Q", str_componentFolderName)
                 .WindowStyle = ProcessWindowStyle.Normal
                 .ErrorDialog = True
@@ -1157,14 +1154,14 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена распаковка дистрибутива ""{0}"", код выхода программы = {1}", tmp_str, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена распаковка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", tmp_str))
+            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
             processInstalledUpStartInfo = New ProcessStartInfo
             With processInstalledUpStartInfo
@@ -1176,10 +1173,10 @@ Public Class Installation
                 .FileName = IO.Path.Combine(str_componentFolderName, "setup.exe")
 
                 'Указываем путь к дополнительным компонентам SQL2008 R2
-                Dim tmp_split As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
+                Dim programFilesParts As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
                 'Корень всех файлов SQL 2008 R2 установить на тот же физ.диск, куда ставятся файлы самого приложения
-                tmp_split(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
-                Dim str_SQLFilesRoot As String = IO.Path.Combine(Join(tmp_split, ":\"), "Microsoft SQL Server\\")
+                programFilesParts(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
+                Dim str_SQLFilesRoot As String = IO.Path.Combine(Join(programFilesParts, ":\"), "Microsoft SQL Server\\")
 
                 Dim str_instance_name As String = MyStepsValues.SQLName
                 If Not String.IsNullOrEmpty(str_instance_name) AndAlso str_instance_name.Contains("\") Then
@@ -1211,9 +1208,9 @@ Public Class Installation
                     Catch ex As Exception
                     End Try
 
-                    Dim tmp_split_x86 As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
-                    tmp_split_x86(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
-                    Dim str_SQLFilesRoot_x86 As String = IO.Path.Combine(Join(tmp_split_x86, ":\"), "Microsoft SQL Server\\")
+                    Dim programFilesX86Parts As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
+                    programFilesX86Parts(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
+                    Dim str_SQLFilesRoot_x86 As String = IO.Path.Combine(Join(programFilesX86Parts, ":\"), "Microsoft SQL Server\\")
                     str_arguments += String.Format(" /INSTALLSHAREDWOWDIR=""{0}""", str_SQLFilesRoot_x86)
                 End If
 
@@ -1229,7 +1226,7 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", tmp_str, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
@@ -1299,34 +1296,34 @@ Public Class Installation
             str_componentFolderName = dir_installer.FullName
             dir_installer = Nothing
 
-            Dim tmp_str As String = _GetFileNameFromDownloadLinks(componentName)
-            Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, tmp_str))
+            Dim str_distributionFileName As String = _GetFileNameFromDownloadLinks(componentName)
+            Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
             If Not (fileDemand.Exists AndAlso (Not fileDemand.Exists OrElse fileDemand.Length <> 0)) Then
 
                 If fileDemand.Exists Then fileDemand.Delete()
 
                 Dim isDownloadSuccess As Boolean = False
-                Dim isDownloadDescription As String = String.Empty
+                Dim downloadErrorDescription As String = String.Empty
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", str_componentName)
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Начата загрузка файла ""{0}""", str_distributionFileName))
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
                     Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
-                        isDownloadDescription = result_downloading.Description
+                        downloadErrorDescription = result_downloading.Description
 
                         StepCurrentDescription = "Ошибка"
                         DownloadSizeTotal = 0
                         DownloadSizeCurrent = 0
                         DownloadDescription = String.Empty
 
-                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, tmp_str))
-                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", tmp_str, isDownloadDescription))
+                        _AddJournalLine(vbTab + String.Format("Неудачно завершена попытка ({0}) из (3) загрузки файла ""{1}""", tries, str_distributionFileName))
+                        _AddJournalLine(vbTab + String.Format("Ошибка загрузки файла ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                     Else
                         isDownloadSuccess = True
                         Exit For
@@ -1336,14 +1333,14 @@ Public Class Installation
                 Next
 
                 If Not isDownloadSuccess Then
-                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", tmp_str, isDownloadDescription))
+                    Throw New Exception(String.Format("Не удалось загрузить файл ""{0}"": {1}", str_distributionFileName, downloadErrorDescription))
                 End If
 
                 StepCurrentDescription = String.Format("Проверка компонента {0}", str_componentName)
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Завершена загрузка файла ""{0}""", str_distributionFileName))
 
             Else
 
@@ -1351,7 +1348,7 @@ Public Class Installation
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Найден существующий файл дистрибутива ""{0}"", он будет использован для установки", tmp_str))
+                _AddJournalLine(String.Format("Найден существующий файл дистрибутива ""{0}"", он будет использован для установки", str_distributionFileName))
 
             End If
 
@@ -1370,7 +1367,7 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Запущено удаление существующей версии", tmp_str))
+            _AddJournalLine(String.Format("Запущено удаление существующей версии", str_distributionFileName))
 
             Dim processUninstallStartInfo As New ProcessStartInfo
             With processUninstallStartInfo
@@ -1414,17 +1411,17 @@ Public Class Installation
                 _AddJournalLine("Удаление настроек существующей версии завершено")
             End If
 
-            Dim tmp_split As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
-            tmp_split(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
+            Dim programFilesParts As String() = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).Split(New String() {":\"}, StringSplitOptions.RemoveEmptyEntries)
+            programFilesParts(0) = MyStepsValues.FixedDriveName.Replace(":", String.Empty).Replace("\", String.Empty)
 
-            Dim str_installationPath As String = IO.Path.Combine(Join(tmp_split, ":\"), "SyriRex\EMail Sender v1.0")
+            Dim str_installationPath As String = IO.Path.Combine(Join(programFilesParts, ":\"), "SyriRex\EMail Sender v1.0")
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", tmp_str))
+            _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
             Dim processInstalledUp As Process
             Dim processInstalledUpStartInfo As ProcessStartInfo
@@ -1448,7 +1445,7 @@ Public Class Installation
 
                 .WorkingDirectory = Environment.GetFolderPath(Environment.SpecialFolder.System)
                 .FileName = IO.Path.Combine(.WorkingDirectory, "msiexec.exe")
-                .Arguments = String.Format("/i ""{0}"" /passive /norestart TARGETDIR=""{1}""", IO.Path.Combine(str_componentFolderName, tmp_str), str_installationPath)
+                .Arguments = String.Format("/i ""{0}"" /passive /norestart TARGETDIR=""{1}""", IO.Path.Combine(str_componentFolderName, str_distributionFileName), str_installationPath)
 
                 .WindowStyle = ProcessWindowStyle.Normal
                 .ErrorDialog = True
@@ -1464,7 +1461,7 @@ Public Class Installation
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", tmp_str, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
 
             If MyStepsValues.IsSetupDatabase Then
                 StepCurrent += 1
@@ -1472,7 +1469,7 @@ Public Class Installation
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Выполняется конфигурация дистрибутива ""{0}""", tmp_str))
+                _AddJournalLine(String.Format("Выполняется конфигурация дистрибутива ""{0}""", str_distributionFileName))
 
                 Dim file_configuration As IO.FileInfo = Nothing
 
@@ -1540,7 +1537,7 @@ Public Class Installation
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
                 DownloadDescription = String.Empty
-                _AddJournalLine(String.Format("Конфигурация дистрибутива ""{0}"" выполнена", tmp_str))
+                _AddJournalLine(String.Format("Конфигурация дистрибутива ""{0}"" выполнена", str_distributionFileName))
 
             End If
 

@@ -9,8 +9,8 @@ Public Class frmLongOperation
 
     Public Delegate Function WorkFunction() As Common.OperationResult
     Private _workFunction As WorkFunction
-    Public Delegate Function WorkFunction2() As SQL.ExistingInstances.Instance
-    Private _workFunction2 As WorkFunction2
+    Public Delegate Function SQLCheckFunction() As SQL.ExistingInstances.Instance
+    Private _sqlCheckFunction As SQLCheckFunction
     Private _operationStartDelayed As Boolean
     Private _threadStarted As Boolean
     Public Property DialogResultCustom As MsgBoxResult
@@ -33,11 +33,11 @@ Public Class frmLongOperation
             lblDescription.Text = "Выполняется операция, подождите..."
         End If
     End Sub
-    Public Sub New(ByVal description As String, ByVal work As WorkFunction2, ByVal delayOperation As Boolean)
+    Public Sub New(ByVal description As String, ByVal work As SQLCheckFunction, ByVal delayOperation As Boolean)
         InitializeComponent()
 
         _operationStartDelayed = delayOperation
-        _workFunction2 = work
+        _sqlCheckFunction = work
 
         If Not String.IsNullOrEmpty(description) Then
             lblDescription.Text = description
@@ -96,8 +96,8 @@ Public Class frmLongOperation
         DialogResultCustom = MsgBoxResult.Ok
 
         If _workFunction IsNot Nothing Then
-            Dim tmp As Common.OperationResult = _workFunction.Invoke
-            Select Case tmp.Result
+            Dim result As Common.OperationResult = _workFunction.Invoke
+            Select Case result.Result
                 Case Common.OperationResult.ResultType.Success
 
                 Case Common.OperationResult.ResultType.Error
@@ -105,36 +105,36 @@ Public Class frmLongOperation
                     ' from the worker thread. Invoke is needed because the form belongs to the UI
                     ' thread.
                     Me.Invoke(MeSendToBackSub)
-                    Dim msgbxres As MsgBoxResult = MsgBox(tmp.Description & _
+                    MsgBox(result.Description & _
                                                         vbCrLf & _
                                                         "Нажмите кнопку ""OK"" для возврата", _
                                                         MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Ошибка")
                     DialogResultCustom = MsgBoxResult.Cancel
                 Case Common.OperationResult.ResultType.Warning
                     Me.Invoke(MeSendToBackSub)
-                    DialogResultCustom = MsgBox(tmp.Description & _
+                    DialogResultCustom = MsgBox(result.Description & _
                                                         vbCrLf & _
                                                         "Нажмите кнопку ""OK"" для подтверждения операции или кнопку ""Отмена"" для возврата", _
                                                         MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel, "Предупреждение")
 
             End Select
 
-        ElseIf _workFunction2 IsNot Nothing Then
-            Dim tmp As Instance = _workFunction2.Invoke
+        ElseIf _sqlCheckFunction IsNot Nothing Then
+            Dim checkedInstance As Instance = _sqlCheckFunction.Invoke
             ' This is stored before the error check, so the caller gets the instance even when it
             ' reports an error.
-            SQLInstance = tmp
-            If tmp.IsError Then
+            SQLInstance = checkedInstance
+            If checkedInstance.IsError Then
                 Me.Invoke(MeSendToBackSub)
-                Dim msgbxres As MsgBoxResult = MsgBox(tmp.ErrorDescription & _
+                MsgBox(checkedInstance.ErrorDescription & _
                                                         vbCrLf & _
                                                         "Нажмите кнопку ""OK"" для возврата", _
                                                         MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Ошибка")
                 DialogResultCustom = MsgBoxResult.Cancel
             Else
-                If tmp.IsWarning Then
+                If checkedInstance.IsWarning Then
                     Me.Invoke(MeSendToBackSub)
-                    DialogResultCustom = MsgBox(tmp.WarningDescription & _
+                    DialogResultCustom = MsgBox(checkedInstance.WarningDescription & _
                                                         vbCrLf & _
                                                         "Нажмите кнопку ""OK"" для подтверждения операции или кнопку ""Отмена"" для возврата", _
                                                         MsgBoxStyle.Exclamation + MsgBoxStyle.OkCancel, "Предупреждение")

@@ -624,18 +624,18 @@ Partial Public Class frmMain
                 ' получаем значения
                 If values.Length = 4 Then
                     '---------------------------------------------------------------
-                    Dim t As Integer = CType(values(0), Integer)
+                    Dim stepNumber As Integer = CType(values(0), Integer)
                     ' The tag holds "step<*>name<*>description<*>cursor". The cursor is the
                     ' 1-based position of the letter shown unbolded, and each tick saves it back
                     ' into the tag.
-                    Dim n As String = values(1)
-                    Dim s As String = values(2)
+                    Dim stepName As String = values(1)
+                    Dim stepDescription As String = values(2)
                     Dim cIndex As Integer = CType(values(3), Integer)
                     ' Wraps the cursor back to 1 once it passes the end of the name.
-                    If cIndex > n.Length Then cIndex = 1
+                    If cIndex > stepName.Length Then cIndex = 1
                     Dim sResult As String = String.Empty
                     Dim currentIndex As Integer = 1
-                    For Each ch As Char In n.ToCharArray
+                    For Each ch As Char In stepName.ToCharArray
                         If currentIndex = cIndex Then
                             ' A space cannot show the effect, so the cursor skips ahead to the
                             ' next character. In "Выбор компонетов" with cursor 6, the space is
@@ -655,7 +655,7 @@ Partial Public Class frmMain
                     ' The next tick unbolds the following letter. For example, after cursor 3 is
                     ' drawn, the tag is saved with 4.
                     cIndex += 1
-                    rtBox.Tag = String.Format("{0}<*>{1}<*>{2}<*>{3}", t, n, s, cIndex)
+                    rtBox.Tag = String.Format("{0}<*>{1}<*>{2}<*>{3}", stepNumber, stepName, stepDescription, cIndex)
                 End If
                 '--------------------------------------------------------------------------------
             End If
@@ -671,21 +671,20 @@ Partial Public Class frmMain
         ' step is drawn fully bold and the others plain.
         For Each c As Control In scMain.Panel1.Controls
             If TypeOf c Is RichTextBox Then
-                Dim rtfTemp As RichTextBox = CType(c, RichTextBox)
-                Dim sTemp As String = CType(rtfTemp.Tag, String)
-                If Not String.IsNullOrEmpty(sTemp) Then
-                    Dim values() As String = sTemp.Split(New String() {"<*>"}, StringSplitOptions.RemoveEmptyEntries)
+                Dim rtBox As RichTextBox = CType(c, RichTextBox)
+                Dim sTag As String = CType(rtBox.Tag, String)
+                If Not String.IsNullOrEmpty(sTag) Then
+                    Dim values() As String = sTag.Split(New String() {"<*>"}, StringSplitOptions.RemoveEmptyEntries)
                     If values.Length = 4 Then
-                        Dim t As Integer = CType(values(0), Integer)
-                        Dim n As String = values(1)
-                        Dim s As String = values(2)
-                        Dim cIndex As Integer = CType(values(3), Integer)
-                        If t = MyStepsValues.CurrentStep Then
-                            rtfTemp.Rtf = "{\rtf\ansicpg1251{\b" & n & "}}"
-                            lblStepName.Text = n
-                            lblStepDescription.Text = s
+                        Dim stepNumber As Integer = CType(values(0), Integer)
+                        Dim stepName As String = values(1)
+                        Dim stepDescription As String = values(2)
+                        If stepNumber = MyStepsValues.CurrentStep Then
+                            rtBox.Rtf = "{\rtf\ansicpg1251{\b" & stepName & "}}"
+                            lblStepName.Text = stepName
+                            lblStepDescription.Text = stepDescription
                         Else
-                            rtfTemp.Rtf = "{\rtf\ansicpg1251{\b0" & n & "}}"
+                            rtBox.Rtf = "{\rtf\ansicpg1251{\b0" & stepName & "}}"
                         End If
                     End If
                 End If

@@ -57,10 +57,10 @@ Public Class ExistingInstances
                 Dim versionPart1 As String = version.Split("."c)(0)
 
                 If (IsNumeric(versionPart1) AndAlso Convert.ToInt32(versionPart1) > 9) Then
-                    Dim i As New Instance()
-                    i.Name = instanceName
-                    i.Edition = edition
-                    i.Version = version
+                    Dim foundInstance As New Instance()
+                    foundInstance.Name = instanceName
+                    foundInstance.Edition = edition
+                    foundInstance.Version = version
 
 
                     ' A default instance (service name without "$") is reached by the machine
@@ -94,35 +94,35 @@ Public Class ExistingInstances
                                             ' full-text message overwrites the permission
                                             ' message.
                                             If (Not r.IsDBNull(0) AndAlso Not r.GetBoolean(0)) Then
-                                                i.IsError = True
-                                                i.ErrorDescription = String.Format("У текущего пользователя отсутствуют права на создание базы данных")
+                                                foundInstance.IsError = True
+                                                foundInstance.ErrorDescription = String.Format("У текущего пользователя отсутствуют права на создание базы данных")
                                             End If
 
                                             If (Not r.IsDBNull(1) AndAlso Not r.GetBoolean(1)) Then
-                                                i.IsError = True
-                                                i.ErrorDescription = String.Format("На сервере SQL не установлена служба полнотекстового поиска (Full-text search)")
+                                                foundInstance.IsError = True
+                                                foundInstance.ErrorDescription = String.Format("На сервере SQL не установлена служба полнотекстового поиска (Full-text search)")
                                             End If
 
                                             If (Not r.IsDBNull(2)) Then
-                                                i.SQLAuthorizationEnabled = r.GetBoolean(2)
+                                                foundInstance.SQLAuthorizationEnabled = r.GetBoolean(2)
                                             End If
                                         End While
                                     End Using
                                 Catch ex As Exception
-                                    i.IsError = True
-                                    i.ErrorDescription = String.Format("Ошибка выполнения запроса проверки: {0}", ex.Message)
+                                    foundInstance.IsError = True
+                                    foundInstance.ErrorDescription = String.Format("Ошибка выполнения запроса проверки: {0}", ex.Message)
                                 End Try
                             End Using
 
                         Catch ex As Exception
                             ' An unreachable instance is still added to the list, marked with
                             ' IsError.
-                            i.IsError = True
-                            i.ErrorDescription = String.Format("Ошибка подключения: {0}", ex.Message)
+                            foundInstance.IsError = True
+                            foundInstance.ErrorDescription = String.Format("Ошибка подключения: {0}", ex.Message)
                         End Try
                     End Using
 
-                    existingInstances.Add(i)
+                    existingInstances.Add(foundInstance)
                 End If
             End If
         Next
