@@ -66,21 +66,21 @@ Public Class Installation
 
             Dim registryValue As Object
 
-            Select Case CInt(My.Computer.Info.OSVersion.Split(CChar("."))(0))
+            Select Case CInt(My.Computer.Info.OSVersion.Split("."c)(0))
                 Case 5
-                    If CInt(My.Computer.Info.OSVersion.Split(CChar("."))(1)) = 1 Then
+                    If CInt(My.Computer.Info.OSVersion.Split("."c)(1)) = 1 Then
                         OSFamily = OSFamilyType.WinXP
-                    ElseIf CInt(My.Computer.Info.OSVersion.Split(CChar("."))(1)) = 2 Then
+                    ElseIf CInt(My.Computer.Info.OSVersion.Split("."c)(1)) = 2 Then
                         OSFamily = OSFamilyType.WinServer2003
                     End If
                 Case 6
-                    If CInt(My.Computer.Info.OSVersion.Split(CChar("."))(1)) = 0 Then
+                    If CInt(My.Computer.Info.OSVersion.Split("."c)(1)) = 0 Then
                         If My.Computer.Info.OSFullName.ToLowerInvariant.Contains("2008") Then
                             OSFamily = OSFamilyType.WinServer2008
                         Else
                             OSFamily = OSFamilyType.WinVista
                         End If
-                    ElseIf CInt(My.Computer.Info.OSVersion.Split(CChar("."))(1)) = 1 Then
+                    ElseIf CInt(My.Computer.Info.OSVersion.Split("."c)(1)) = 1 Then
                         If My.Computer.Info.OSFullName.ToLowerInvariant.Contains("2008") Then
                             OSFamily = OSFamilyType.WinServer2008R2
                         Else
@@ -108,7 +108,7 @@ Public Class Installation
                 OSLanguage = LanguageType.Russian
             End If
 
-            Dim installerVersionParts As String() = CType(CreateObject("WindowsInstaller.Installer"), WindowsInstaller.Installer).Version.Split(CChar("."))
+            Dim installerVersionParts As String() = CType(CreateObject("WindowsInstaller.Installer"), WindowsInstaller.Installer).Version.Split("."c)
             Me.WindowsInstallerMajor = CInt(installerVersionParts(0))
             Me.WindowsInstallerMinor = CInt(installerVersionParts(1))
             installerVersionParts = Nothing

@@ -640,14 +640,14 @@ Partial Public Class frmMain
                             ' A space cannot show the effect, so the cursor skips ahead to the
                             ' next character. In "Выбор компонетов" with cursor 6, the space is
                             ' passed and "к" is unbolded.
-                            If CType(ch, String) <> Space(1) Then
-                                sResult &= "{\b0" & CType(ch, String) & "}"
+                            If ch <> Space(1) Then
+                                sResult &= "{\b0" & ch & "}"
                             Else
-                                sResult &= CType(ch, String)
+                                sResult &= ch
                                 cIndex += 1
                             End If
                         Else
-                            sResult &= CType(ch, String)
+                            sResult &= ch
                         End If
                         currentIndex += 1
                     Next
