@@ -120,7 +120,7 @@ Public Class Common
                     If remove Then
                         RegKey.DeleteValue("Setup All Components restart", False)
                     Else
-                        RegKey.SetValue("Setup All Components restart", ChrW(34) & FileMeFullName() & ChrW(34) & " /continue", RegistryValueKind.String)
+                        RegKey.SetValue("Setup All Components restart", ControlChars.Quote & FileMeFullName() & ControlChars.Quote & " /continue", RegistryValueKind.String)
                     End If
                 End If
             End Using
@@ -244,8 +244,8 @@ Public Class Common
 
     Public Shared Sub LogEventToFile(ByVal content As String)
 
-        content = ChrW(13) & ChrW(10) &
-            String.Format("{1:HH:mm:ss}:" & ChrW(9) & "{0}", content, Now)
+        content = vbCrLf &
+            String.Format("{1:HH:mm:ss}:" & vbTab & "{0}", content, Now)
 
         If String.IsNullOrEmpty(LogFilePath) Then
             LogFilePath = Common.FileMeFullName & ".log.txt"
@@ -257,7 +257,7 @@ Public Class Common
                     StrDup(40, "-") &
                     String.Format(" Запуск программы установки {0:dd.MM.yyyy, в HH:mm:ss} ", Now) &
                     StrDup(40, "-") &
-                    ChrW(13) & ChrW(10) &
+                    vbCrLf &
                     content
             End If
             _logFileInfo = Nothing
@@ -353,10 +353,10 @@ Public Class Common
         fileInfo2Delete = Nothing
 
         Dim stringScript = String.Format(
-                ":begin" & ChrW(13) & ChrW(10) &
-                "@timeout /t 2 /nobreak" & ChrW(13) & ChrW(10) &
-                "@del /F /Q ""{0}""" & ChrW(13) & ChrW(10) &
-                "@if exist ""{0}"" goto begin" & ChrW(13) & ChrW(10) &
+                ":begin" & vbCrLf &
+                "@timeout /t 2 /nobreak" & vbCrLf &
+                "@del /F /Q ""{0}""" & vbCrLf &
+                "@if exist ""{0}"" goto begin" & vbCrLf &
                 "@del /F /Q ""{1}""", Common.FileMeName, "cleanup.bat")
         My.Computer.FileSystem.WriteAllText(Path.Combine(Common.FileMePath, "cleanup.bat"), stringScript, False, Encoding.GetEncoding(1251))
 

@@ -81,9 +81,9 @@ Public Class MyStepsValues
 #Region "Шаги"
 
     ''' <summary>
-    ''' Matches minStepNumber. LoadSettings overwrites it with the saved step.
+    ''' LoadSettings overwrites it with the saved step.
     ''' </summary>
-    Public Shared Property CurrentStep As Integer = 1 'minStepNumber
+    Public Shared Property CurrentStep As Integer = minStepNumber
 
     Public Shared ReadOnly Property CanExit As Boolean
         Get
@@ -122,7 +122,7 @@ Public Class MyStepsValues
             If CurrentStep = 5 Or CurrentStep = 6 Then bResult = False
             ' From the final step, going back to registration is allowed only if the database was
             ' chosen and installed and registration is not yet done.
-            If CurrentStep = 7 Then bResult = _IsInstalledDatabase And IsSetupDatabase And Not RegistrationIsCompleted
+            If CurrentStep = maxStepNumber Then bResult = _IsInstalledDatabase And IsSetupDatabase And Not RegistrationIsCompleted
             Return bResult And Not _IsStepInitializing
         End Get
     End Property
@@ -163,7 +163,7 @@ Public Class MyStepsValues
             ' Registration writes to the database, so step 6 is skipped when no database is chosen
             ' or installed.
             If Not IsSetupDatabase Or Not _IsInstalledDatabase Then
-                CurrentStep = 7
+                CurrentStep = maxStepNumber
             Else
                 CurrentStep = 6
             End If

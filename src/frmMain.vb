@@ -553,7 +553,7 @@ Partial Public Class frmMain
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
         ' On step 7 the button finishes without asking. On other steps, cleanup is offered only
         ' after the exit is confirmed.
-        If MyStepsValues.CurrentStep <> 7 Then
+        If MyStepsValues.CurrentStep <> MyStepsValues.maxStepNumber Then
             If MsgBox("Завершить работу программы установки ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                 If MsgBox("Вы хотите удалить программу установки и все загруженные дистрибутивы ?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     ' Cleanup runs before the form closes.
@@ -691,7 +691,7 @@ Partial Public Class frmMain
             End If
         Next
 
-        If MyStepsValues.CurrentStep = 7 Then
+        If MyStepsValues.CurrentStep = MyStepsValues.maxStepNumber Then
             btnExit.Text = "Завершить"
         Else
             btnExit.Text = "Выход"
@@ -765,7 +765,7 @@ Partial Public Class frmMain
 
         End If
 
-        If MyStepsValues.CurrentStep = 7 Then
+        If MyStepsValues.CurrentStep = MyStepsValues.maxStepNumber Then
             ' заполнение пользовательскими выборами + проверки
             cbS7RunClient.Checked = MyStepsValues.OnExitRunClient
             cbS7RunService.Checked = MyStepsValues.OnExitRunService
