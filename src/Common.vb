@@ -175,8 +175,8 @@ Public Class Common
 
                     If (value IsNot Nothing AndAlso TypeOf (value) Is String()) Then
 
-                        Dim mvIn As String() = DirectCast(value, String())
-                        For Each item In mvIn
+                        Dim entries As String() = DirectCast(value, String())
+                        For Each item In entries
                             If (Not String.IsNullOrEmpty(item)) Then
                                 result = True : Exit Try
                             End If
@@ -191,8 +191,8 @@ Public Class Common
                     value = regKey.GetValue("SetupExecute")
 
                     If (value IsNot Nothing AndAlso TypeOf (value) Is String()) Then
-                        Dim mvIn As String() = DirectCast(value, String())
-                        For Each item In mvIn
+                        Dim entries As String() = DirectCast(value, String())
+                        For Each item In entries
                             If (Not String.IsNullOrEmpty(item)) Then
                                 result = True : Exit Try
                             End If

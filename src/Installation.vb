@@ -91,9 +91,9 @@ Public Class Installation
             End Select
 
             Try
-                Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", False)
+                Using regKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", False)
 
-                    Dim processorArchitecture As String = CStr(regKeyTmp.GetValue("PROCESSOR_ARCHITECTURE"))
+                    Dim processorArchitecture As String = CStr(regKey.GetValue("PROCESSOR_ARCHITECTURE"))
                     If processorArchitecture.ToLowerInvariant = "amd64" Then OSArchitecture = ArchitectureType.x64
                     If processorArchitecture.ToLowerInvariant = "x86" Then OSArchitecture = ArchitectureType.x32
 
@@ -114,14 +114,14 @@ Public Class Installation
             installerVersionParts = Nothing
 
             Try
-                Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v3.5", False)
+                Using regKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\v3.5", False)
 
-                    If regKeyTmp IsNot Nothing Then
-                        registryValue = regKeyTmp.GetValue("Install")
+                    If regKey IsNot Nothing Then
+                        registryValue = regKey.GetValue("Install")
                         If registryValue IsNot Nothing Then
                             Me.IsInstalledFramework35 = (CInt(registryValue) = 1)
                             If Me.IsInstalledFramework35 Then
-                                registryValue = regKeyTmp.GetValue("SP")
+                                registryValue = regKey.GetValue("SP")
                                 If registryValue IsNot Nothing Then
                                     Me.IsInstalledFramework35 = (CInt(registryValue) = 1)
                                 End If
@@ -135,10 +135,10 @@ Public Class Installation
             End Try
 
             Try
-                Using regKeyTmp As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\PowerShell\1", False)
+                Using regKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\PowerShell\1", False)
 
-                    If regKeyTmp IsNot Nothing Then
-                        registryValue = regKeyTmp.GetValue("Install")
+                    If regKey IsNot Nothing Then
+                        registryValue = regKey.GetValue("Install")
                         If registryValue IsNot Nothing Then
                             Me.IsInstalledPowerShell = (CInt(registryValue) = 1)
                         End If
@@ -826,9 +826,9 @@ Public Class Installation
 
             componentName = componentName.Trim.ToUpper
 
-            Dim processInstalledUp As Process
-            Dim processInstalledUpStartInfo As ProcessStartInfo
-            Dim processInstalledExitCodeText As String
+            Dim installerProcess As Process
+            Dim installerStartInfo As ProcessStartInfo
+            Dim installerExitCodeText As String
             Dim str_distributionFileName As String
 
             Dim str_componentName As String
@@ -868,27 +868,27 @@ Public Class Installation
             str_componentFolderName = dir_installer.FullName
             dir_installer = Nothing
 
-            Dim fileDemand As IO.FileInfo
+            Dim distributionFile As IO.FileInfo
 
             'Для .NET Framework используем полную сборку, если она уже есть в папке, иначе только загрузчик
             If componentName = "DNF" Then
                 str_distributionFileName = _GetFileNameFromDownloadLinks("DNF,Full")
-                fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
-                If fileDemand.Exists Then
+                distributionFile = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
+                If distributionFile.Exists Then
                     componentName = "DNF,Full"
                 Else
                     componentName = "DNF,Bootstrapper"
                 End If
-                fileDemand = Nothing
+                distributionFile = Nothing
             End If
 
             str_distributionFileName = _GetFileNameFromDownloadLinks(componentName)
 
-            fileDemand = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
+            distributionFile = New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
 
-            If Not (fileDemand.Exists AndAlso (Not fileDemand.Exists OrElse fileDemand.Length <> 0)) Then
+            If Not (distributionFile.Exists AndAlso (Not distributionFile.Exists OrElse distributionFile.Length <> 0)) Then
 
-                If fileDemand.Exists Then fileDemand.Delete()
+                If distributionFile.Exists Then distributionFile.Delete()
 
                 Dim isDownloadSuccess As Boolean = False
                 Dim downloadErrorDescription As String = String.Empty
@@ -901,7 +901,7 @@ Public Class Installation
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, distributionFile.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
                         downloadErrorDescription = result_downloading.Description
 
@@ -940,7 +940,7 @@ Public Class Installation
 
             End If
 
-            fileDemand = Nothing
+            distributionFile = Nothing
 
             StepCurrentDescription = "Готово"
             DownloadSizeTotal = 0
@@ -957,8 +957,8 @@ Public Class Installation
             DownloadDescription = String.Empty
             _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
-            processInstalledUpStartInfo = New ProcessStartInfo
-            With processInstalledUpStartInfo
+            installerStartInfo = New ProcessStartInfo
+            With installerStartInfo
                 .CreateNoWindow = False
                 .UseShellExecute = False
 
@@ -975,17 +975,17 @@ Public Class Installation
                 .WindowStyle = ProcessWindowStyle.Normal
                 .ErrorDialog = True
             End With
-            processInstalledUp = Process.Start(processInstalledUpStartInfo)
-            processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
+            installerProcess = Process.Start(installerStartInfo)
+            installerProcess.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
-            processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
-            processInstalledUp.Dispose()
+            installerExitCodeText = Hex(installerProcess.ExitCode)
+            installerProcess.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, installerExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
@@ -993,7 +993,7 @@ Public Class Installation
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
             _AddJournalLine("Проверка необходимости перезагрузки")
-            If processInstalledExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
+            If installerExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
                 StepCurrentDescription = "Проверка перезагрузки"
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
@@ -1048,16 +1048,16 @@ Public Class Installation
             dir_installer = Nothing
 
             For Each link As String In _GetFileNamesFromDownloadLinks("SSE")
-                Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, link))
-                If fileDemand.Exists Then
-                    If fileDemand.Length > 0 Then
-                        str_distributionFileName = fileDemand.Name
+                Dim distributionFile As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, link))
+                If distributionFile.Exists Then
+                    If distributionFile.Length > 0 Then
+                        str_distributionFileName = distributionFile.Name
                     Else
-                        fileDemand.Delete()
+                        distributionFile.Delete()
                     End If
                     Exit For
                 End If
-                fileDemand = Nothing
+                distributionFile = Nothing
             Next
 
             If String.IsNullOrEmpty(str_distributionFileName) Then
@@ -1129,13 +1129,13 @@ Public Class Installation
             DownloadDescription = String.Empty
             _AddJournalLine(String.Format("Начата распаковка файла дистрибутива ""{0}"" в папку ""{1}""", str_distributionFileName, str_componentFolderName))
 
-            Dim processInstalledUp As Process
-            Dim processInstalledUpStartInfo As ProcessStartInfo
-            Dim processInstalledExitCodeText As String
+            Dim installerProcess As Process
+            Dim installerStartInfo As ProcessStartInfo
+            Dim installerExitCodeText As String
             Dim str_arguments As String
 
-            processInstalledUpStartInfo = New ProcessStartInfo
-            With processInstalledUpStartInfo
+            installerStartInfo = New ProcessStartInfo
+            With installerStartInfo
                 .CreateNoWindow = False
                 .UseShellExecute = False
                 .WorkingDirectory = str_componentFolderName
@@ -1144,17 +1144,17 @@ Public Class Installation
                 .WindowStyle = ProcessWindowStyle.Normal
                 .ErrorDialog = True
             End With
-            processInstalledUp = Process.Start(processInstalledUpStartInfo)
-            processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
+            installerProcess = Process.Start(installerStartInfo)
+            installerProcess.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
-            processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
-            processInstalledUp.Dispose()
+            installerExitCodeText = Hex(installerProcess.ExitCode)
+            installerProcess.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена распаковка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена распаковка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, installerExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
@@ -1163,8 +1163,8 @@ Public Class Installation
             DownloadDescription = String.Empty
             _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
-            processInstalledUpStartInfo = New ProcessStartInfo
-            With processInstalledUpStartInfo
+            installerStartInfo = New ProcessStartInfo
+            With installerStartInfo
                 .CreateNoWindow = False
                 .UseShellExecute = False
                 .WindowStyle = ProcessWindowStyle.Normal
@@ -1216,17 +1216,17 @@ Public Class Installation
 
                 .Arguments = str_arguments
             End With
-            processInstalledUp = Process.Start(processInstalledUpStartInfo)
-            processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
+            installerProcess = Process.Start(installerStartInfo)
+            installerProcess.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
-            processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
-            processInstalledUp.Dispose()
+            installerExitCodeText = Hex(installerProcess.ExitCode)
+            installerProcess.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, installerExitCodeText))
 
             StepCurrent += 1
             StepCurrentDescription = String.Format("Установка компонента {0}", "Microsoft SQL Server Express 2008 R2")
@@ -1234,7 +1234,7 @@ Public Class Installation
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
             _AddJournalLine("Проверка необходимости перезагрузки")
-            If processInstalledExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
+            If installerExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
                 StepCurrentDescription = "Проверка перезагрузки"
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0
@@ -1297,10 +1297,10 @@ Public Class Installation
             dir_installer = Nothing
 
             Dim str_distributionFileName As String = _GetFileNameFromDownloadLinks(componentName)
-            Dim fileDemand As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
-            If Not (fileDemand.Exists AndAlso (Not fileDemand.Exists OrElse fileDemand.Length <> 0)) Then
+            Dim distributionFile As New IO.FileInfo(IO.Path.Combine(str_componentFolderName, str_distributionFileName))
+            If Not (distributionFile.Exists AndAlso (Not distributionFile.Exists OrElse distributionFile.Length <> 0)) Then
 
-                If fileDemand.Exists Then fileDemand.Delete()
+                If distributionFile.Exists Then distributionFile.Delete()
 
                 Dim isDownloadSuccess As Boolean = False
                 Dim downloadErrorDescription As String = String.Empty
@@ -1313,7 +1313,7 @@ Public Class Installation
 
                 'Несколько попыток по загрузке файла
                 For tries As Integer = 1 To 3
-                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, fileDemand.FullName)
+                    Dim result_downloading As OperationResult = _DownloadFileWeb(_GetDownloadLinks(componentName, False, False, False).ToArray, distributionFile.FullName)
                     If result_downloading.Result <> OperationResult.ResultType.Success Then
                         downloadErrorDescription = result_downloading.Description
 
@@ -1352,7 +1352,7 @@ Public Class Installation
 
             End If
 
-            fileDemand = Nothing
+            distributionFile = Nothing
 
             StepCurrentDescription = "Готово"
             DownloadSizeTotal = 0
@@ -1423,12 +1423,12 @@ Public Class Installation
             DownloadDescription = String.Empty
             _AddJournalLine(String.Format("Запущена установка дистрибутива ""{0}""", str_distributionFileName))
 
-            Dim processInstalledUp As Process
-            Dim processInstalledUpStartInfo As ProcessStartInfo
-            Dim processInstalledExitCodeText As String
+            Dim installerProcess As Process
+            Dim installerStartInfo As ProcessStartInfo
+            Dim installerExitCodeText As String
 
-            processInstalledUpStartInfo = New ProcessStartInfo
-            With processInstalledUpStartInfo
+            installerStartInfo = New ProcessStartInfo
+            With installerStartInfo
                 .CreateNoWindow = False
                 .UseShellExecute = False
 
@@ -1451,17 +1451,17 @@ Public Class Installation
                 .ErrorDialog = True
             End With
 
-            processInstalledUp = Process.Start(processInstalledUpStartInfo)
-            processInstalledUp.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
+            installerProcess = Process.Start(installerStartInfo)
+            installerProcess.WaitForExit(60000 * CInt(My.Resources.ExternalProcessTimeoutMinutes))
 
-            processInstalledExitCodeText = Hex(processInstalledUp.ExitCode)
-            processInstalledUp.Dispose()
+            installerExitCodeText = Hex(installerProcess.ExitCode)
+            installerProcess.Dispose()
 
             StepCurrentDescription = String.Format("Установка компонента {0}", str_componentName)
             DownloadSizeTotal = 0
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
-            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, processInstalledExitCodeText))
+            _AddJournalLine(String.Format("Завершена установка дистрибутива ""{0}"", код выхода программы = {1}", str_distributionFileName, installerExitCodeText))
 
             If MyStepsValues.IsSetupDatabase Then
                 StepCurrent += 1
@@ -1481,15 +1481,15 @@ Public Class Installation
                 dir_componentConfiguration = Nothing
 
                 'Внесение изменений в файл настроек
-                Dim xmlDocumentDemand As System.Xml.XmlDocument = Nothing
+                Dim configurationDocument As System.Xml.XmlDocument = Nothing
 
                 If file_configuration IsNot Nothing Then
 
-                    xmlDocumentDemand = New System.Xml.XmlDocument
-                    xmlDocumentDemand.XmlResolver = Nothing
-                    xmlDocumentDemand.Load(file_configuration.FullName)
+                    configurationDocument = New System.Xml.XmlDocument
+                    configurationDocument.XmlResolver = Nothing
+                    configurationDocument.Load(file_configuration.FullName)
 
-                    For Each nodeItem As System.Xml.XmlNode In xmlDocumentDemand.SelectNodes("//self::setting")
+                    For Each nodeItem As System.Xml.XmlNode In configurationDocument.SelectNodes("//self::setting")
 
                         If nodeItem.Attributes("name") IsNot Nothing Then
 
@@ -1529,7 +1529,7 @@ Public Class Installation
 
                     Next
 
-                    xmlDocumentDemand.Save(file_configuration.FullName)
+                    configurationDocument.Save(file_configuration.FullName)
 
                 End If
 
@@ -1547,7 +1547,7 @@ Public Class Installation
             DownloadSizeCurrent = 0
             DownloadDescription = String.Empty
             _AddJournalLine("Проверка необходимости перезагрузки")
-            If processInstalledExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
+            If installerExitCodeText.EndsWith("BC2") Or IsOSRestartPending() Then
                 StepCurrentDescription = "Проверка перезагрузки"
                 DownloadSizeTotal = 0
                 DownloadSizeCurrent = 0

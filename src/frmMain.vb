@@ -178,8 +178,8 @@ Partial Public Class frmMain
         If cmb.SelectedItem IsNot Nothing Then
             ' With a DataTable as DataSource the items are DataRowView, and column 0 holds the
             ' displayed drive text.
-            Dim n As DataRowView = DirectCast(cmb.SelectedItem, DataRowView)
-            Dim sel As String = CType(n.Item(0), String)
+            Dim rowView As DataRowView = DirectCast(cmb.SelectedItem, DataRowView)
+            Dim sel As String = CType(rowView.Item(0), String)
             If Not String.IsNullOrEmpty(sel) Then
                 ' Keeps the text before the first "(", trimmed, so "D: (120 GB)" gives "D:". Text
                 ' with no "(" is kept whole. Text starting with "(" yields the part after it,

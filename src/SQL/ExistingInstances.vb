@@ -174,20 +174,20 @@ Public Class ExistingInstances
     ''' </summary>
     Private Shared Function _GetCorrectWmiNameSpace() As String
         Dim defaultNS As String = "root\Microsoft\sqlserver"
-        Dim topLevelManagementInterfaces As New List(Of String)
+        Dim childNamespaces As New List(Of String)
 
         Try
-            Dim managementInterfaces = New Management.ManagementClass(New Management.ManagementScope(defaultNS), New ManagementPath("__namespace"), Nothing)
-            For Each deviceManagementObject As ManagementObject In managementInterfaces.GetInstances()
-                topLevelManagementInterfaces.Add(deviceManagementObject("Name").ToString())
+            Dim namespaceClass = New Management.ManagementClass(New Management.ManagementScope(defaultNS), New ManagementPath("__namespace"), Nothing)
+            For Each namespaceObject As ManagementObject In namespaceClass.GetInstances()
+                childNamespaces.Add(namespaceObject("Name").ToString())
             Next
         Catch ex As Management.ManagementException
         End Try
 
-        If (topLevelManagementInterfaces.Count > 0) Then
-            If (topLevelManagementInterfaces.Contains("ComputerManagement10")) Then
+        If (childNamespaces.Count > 0) Then
+            If (childNamespaces.Contains("ComputerManagement10")) Then
                 defaultNS += "\ComputerManagement10"
-            ElseIf (topLevelManagementInterfaces.Contains("ComputerManagement")) Then
+            ElseIf (childNamespaces.Contains("ComputerManagement")) Then
                 defaultNS += "\ComputerManagement"
             Else
                 defaultNS = String.Empty
